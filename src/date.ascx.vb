@@ -178,7 +178,7 @@ Public Class UserControl_Date
     ''' </summary>
     Protected Sub Page_Load1(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim cultureInfo As CultureInfo
-        Dim mydatasetstr As String = ""
+        Dim html As String = ""
         Dim month(11) As String
         Dim TempVisible As String = ""
         Dim TempSubmit As String = ""
@@ -258,25 +258,25 @@ Public Class UserControl_Date
         If (ShowDayValue = True) Then
             ' Fields post as FormName_Day, _Month and _Year; the empty first option means no
             ' choice. The default selection value 0 matches no option, so the caption shows.
-            mydatasetstr += "<select name=""" & FormNameParam & "_Day"" " & TempVisible & " " & TempSubmit & "><option value="""">" & title1
+            html += "<select name=""" & FormNameParam & "_Day"" " & TempVisible & " " & TempSubmit & "><option value="""">" & title1
             ' The day list is always 1 to 31, whatever the month.
             For i = 1 To 31
-                mydatasetstr += "<option value=""" & CType(i, String) & """"
-                If SelDay = i Then mydatasetstr += " selected"
-                mydatasetstr += ">" & i
+                html += "<option value=""" & CType(i, String) & """"
+                If SelDay = i Then html += " selected"
+                html += ">" & i
             Next
-            mydatasetstr += "</select>"
+            html += "</select>"
 
         End If
 
         If (ShowMonthValue = True) Then
-            mydatasetstr += "<select name=""" & FormNameParam & "_Month"" " & TempVisible & " " & TempSubmit & "><option value="""">" & title2
+            html += "<select name=""" & FormNameParam & "_Month"" " & TempVisible & " " & TempSubmit & "><option value="""">" & title2
             For i = 1 To month.Length
-                mydatasetstr += "<option value=""" & CType(i, String) & """"
-                If SelMonth = i Then mydatasetstr += " selected"
-                mydatasetstr += ">" & month(i - 1)
+                html += "<option value=""" & CType(i, String) & """"
+                If SelMonth = i Then html += " selected"
+                html += ">" & month(i - 1)
             Next
-            mydatasetstr += "</select>"
+            html += "</select>"
         End If
 
         cultureprovider = CultureInfo.InvariantCulture
@@ -301,20 +301,20 @@ Public Class UserControl_Date
         End If
 
         If ShowYearValue = True Then
-            mydatasetstr += "<select name=""" & FormNameParam & "_Year"" " & TempVisible & " " & TempSubmit & "><option value="""">" & title3
+            html += "<select name=""" & FormNameParam & "_Year"" " & TempVisible & " " & TempSubmit & "><option value="""">" & title3
             For i = StYear To EnYear
-                mydatasetstr += "<option value=""" & CStr(i) & """"
-                If SelYear = i Then mydatasetstr += " selected"
+                html += "<option value=""" & CStr(i) & """"
+                If SelYear = i Then html += " selected"
                 ' The value stays the Gregorian year, but the caption uses the culture's calendar,
                 ' so a culture with a non-Gregorian default calendar shows a different year
                 ' number.
                 thedate = New DateTime(i, 1, 1)
-                mydatasetstr += ">" & thedate.ToString("yyyy", cultureInfo)
+                html += ">" & thedate.ToString("yyyy", cultureInfo)
             Next
-            mydatasetstr += "</select>"
+            html += "</select>"
         End If
 
-        DateText.InnerHtml = mydatasetstr
+        DateText.InnerHtml = html
 
     End Sub
 End Class
