@@ -202,7 +202,7 @@ Public Class UserControl_Date
 
         Dim monthTitle As String
         Dim language As String
-        Dim title1, title2, title3 As String
+        Dim dayCaption, monthCaption, yearCaption As String
 
         ' Visible shadows the base property: False renders disabled selects instead of hiding the
         ' control, and browsers do not post disabled fields.
@@ -238,27 +238,27 @@ Public Class UserControl_Date
             If (LangData IsNot Nothing) Then
                 ' The language table needs at least seven rows and a column named "lang" plus
                 ' LangID; rows 4 to 6 hold the day, month and year captions.
-                title1 = "--" + LangData.Rows(4)(language) + "--" 'day
-                title2 = "--" + LangData.Rows(5)(language) + "--" 'month
-                title3 = "--" + LangData.Rows(6)(language) + "--" 'year
+                dayCaption = "--" + LangData.Rows(4)(language) + "--"
+                monthCaption = "--" + LangData.Rows(5)(language) + "--"
+                yearCaption = "--" + LangData.Rows(6)(language) + "--"
             Else
-                title1 = "--Day--"
-                title2 = "--Month--"
-                title3 = "--Year--"
+                dayCaption = "--Day--"
+                monthCaption = "--Month--"
+                yearCaption = "--Year--"
             End If
 
         Else
             monthTitle = "January,February,March,April,May,June,July,August,September,October,November,December"
-            title1 = "--Day--"
-            title2 = "--Month--"
-            title3 = "--Year--"
+            dayCaption = "--Day--"
+            monthCaption = "--Month--"
+            yearCaption = "--Year--"
         End If
 
         month = monthTitle.Split(","c)
         If (ShowDayValue = True) Then
             ' Fields post as FormName_Day, _Month and _Year; the empty first option means no
             ' choice. The default selection value 0 matches no option, so the caption shows.
-            html += "<select name=""" & FormNameParam & "_Day"" " & TempVisible & " " & TempSubmit & "><option value="""">" & title1
+            html += "<select name=""" & FormNameParam & "_Day"" " & TempVisible & " " & TempSubmit & "><option value="""">" & dayCaption
             ' The day list is always 1 to 31, whatever the month.
             For i = 1 To 31
                 html += "<option value=""" & CType(i, String) & """"
@@ -270,7 +270,7 @@ Public Class UserControl_Date
         End If
 
         If (ShowMonthValue = True) Then
-            html += "<select name=""" & FormNameParam & "_Month"" " & TempVisible & " " & TempSubmit & "><option value="""">" & title2
+            html += "<select name=""" & FormNameParam & "_Month"" " & TempVisible & " " & TempSubmit & "><option value="""">" & monthCaption
             For i = 1 To month.Length
                 html += "<option value=""" & CType(i, String) & """"
                 If SelMonth = i Then html += " selected"
@@ -301,7 +301,7 @@ Public Class UserControl_Date
         End If
 
         If ShowYearValue = True Then
-            html += "<select name=""" & FormNameParam & "_Year"" " & TempVisible & " " & TempSubmit & "><option value="""">" & title3
+            html += "<select name=""" & FormNameParam & "_Year"" " & TempVisible & " " & TempSubmit & "><option value="""">" & yearCaption
             For i = StYear To EnYear
                 html += "<option value=""" & CStr(i) & """"
                 If SelYear = i Then html += " selected"
