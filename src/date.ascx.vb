@@ -261,7 +261,7 @@ Public Class UserControl_Date
             html += "<select name=""" & FormNameParam & "_Day"" " & TempVisible & " " & TempSubmit & "><option value="""">" & dayCaption
             ' The day list is always 1 to 31, whatever the month.
             For i = 1 To 31
-                html += "<option value=""" & CType(i, String) & """"
+                html += "<option value=""" & i & """"
                 If SelDay = i Then html += " selected"
                 html += ">" & i
             Next
@@ -272,7 +272,7 @@ Public Class UserControl_Date
         If (ShowMonthValue = True) Then
             html += "<select name=""" & FormNameParam & "_Month"" " & TempVisible & " " & TempSubmit & "><option value="""">" & monthCaption
             For i = 1 To month.Length
-                html += "<option value=""" & CType(i, String) & """"
+                html += "<option value=""" & i & """"
                 If SelMonth = i Then html += " selected"
                 html += ">" & month(i - 1)
             Next
@@ -280,7 +280,6 @@ Public Class UserControl_Date
         End If
 
         cultureprovider = CultureInfo.InvariantCulture
-        thedate = Now()
 
         ' Zero means 100 years back, a positive value means that many years back, a negative value
         ' means the current year. Example: in 2025, 18 gives 2007.
@@ -303,7 +302,7 @@ Public Class UserControl_Date
         If ShowYearValue = True Then
             html += "<select name=""" & FormNameParam & "_Year"" " & TempVisible & " " & TempSubmit & "><option value="""">" & yearCaption
             For i = StYear To EnYear
-                html += "<option value=""" & CStr(i) & """"
+                html += "<option value=""" & i & """"
                 If SelYear = i Then html += " selected"
                 ' The value stays the Gregorian year, but the caption uses the culture's calendar,
                 ' so a culture with a non-Gregorian default calendar shows a different year
